@@ -17,5 +17,14 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("")> _
+        Public ReadOnly Property VendorCode() As String
+            Get
+                Return CType(Me("VendorCode"), String)
+            End Get
+        End Property
     End Class
 End Namespace
