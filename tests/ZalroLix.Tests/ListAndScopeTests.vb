@@ -1,5 +1,3 @@
-Imports System.Xml
-
 Public Class ListAndScopeTests
 
     <Fact>
