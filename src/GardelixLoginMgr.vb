@@ -189,11 +189,12 @@ Public Class GardelixLoginItem
     End Sub
 
     ''' <summary>
-    ''' Resets only the status flags and messages. The ids and keys are kept, and Login() relies on
-    ''' that.
+    ''' Logs out and disposes the Hasp object still held, then resets only the status flags and
+    ''' messages. The ids and keys are kept, and Login() relies on that.
     ''' </summary>
     Private Sub InitVars()
         On Error Resume Next
+        Call LogoutHasp()
         bHaspObject = False
         bLoggIn = False
         bLoggOut = False
@@ -268,8 +269,8 @@ Public Class GardelixLoginMgr
     End Sub
 
     ''' <summary>
-    ''' Open sessions are logged out before the list is emptied, so sessions are closed before their
-    ''' items are dropped.
+    ''' Every item is logged out before the list is emptied, so sessions are closed and Hasp objects
+    ''' disposed before their items are dropped.
     ''' </summary>
     Private Sub ClearItems()
         On Error Resume Next
@@ -282,9 +283,7 @@ Public Class GardelixLoginMgr
         iC = AL_LOGINS.Count - 1
         For iI = 0 To iC
             oSLI = DirectCast(AL_LOGINS(iI), GardelixLoginItem)
-            If oSLI.IsLogIn Then
-                oSLI.Logout()
-            End If
+            oSLI.Logout()
         Next iI
         oSLI = Nothing
         AL_LOGINS.Clear()
@@ -369,7 +368,8 @@ done:
     End Sub
 
     ''' <summary>
-    ''' Unlike LogOut, this calls Logout only for an open session. Both drop the item from the list.
+    ''' Like LogOut, this logs the item out, which also disposes the Hasp object of a failed login,
+    ''' and drops it from the list.
     ''' </summary>
     Public Sub RemoveLoginItem(ByVal Login_Session_Key As String)
         Dim sLI As New GardelixLoginItem
@@ -378,7 +378,7 @@ done:
         If iIndex = -1 Then GoTo done
         sLI = DirectCast(AL_LOGINS(iIndex), GardelixLoginItem)
         If sLI IsNot Nothing Then
-            If sLI.IsLogIn Then sLI.Logout()
+            sLI.Logout()
         End If
         AL_LOGINS.RemoveAt(iIndex)
 done:
