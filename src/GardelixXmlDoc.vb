@@ -142,7 +142,7 @@ Public Class GardelixXmlDoc
         Dim sValue As String = ""
         Dim sRetVal As String = ""
         On Error Resume Next
-        ' Only a top-level node can match here, because child nodes are matched at 207 and 247
+        ' Only a top-level node can match here, because child nodes are matched in the loop below
         ' before recursion, and recursion happens only for non-matching children. When a top-level
         ' node matches, its InnerXml is returned and the attribute name is ignored.
         If oXmlNode.Name.ToLower() = sForElement.ToLower Then
@@ -291,7 +291,7 @@ Public Class GardelixXmlDoc
 
                         End If
                         ' Stops at the first hit; bGotValue may have been set deep inside the
-                        ' recursion at 257.
+                        ' recursion above.
                         If bGotValue Then Exit For
 
                     Next
@@ -393,8 +393,8 @@ Public Class GardelixXmlDoc
                         oXmlElemL1 = CType(oXmlChildNodeL1, XmlElement)
                         ' Only elements named feature that are direct children of the node passed
                         ' in are read. Other element children are not descended into; only
-                        ' non-element children are recursed into at 460. So features must sit
-                        ' directly under a top-level node.
+                        ' non-element children are recursed into, by the Else below. So features
+                        ' must sit directly under a top-level node.
                         If oXmlElemL1.Name.ToLower() = sFeatureElem.ToLower Then
 
 
