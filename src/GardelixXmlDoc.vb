@@ -325,7 +325,6 @@ Public Class GardelixXmlDoc
         Dim oXmlNode As XmlNode
         Dim nIndex As Integer = 0
         Dim nCount As Integer = 0
-        Dim bFound As Boolean = False
 
         oXmlNodes = oXmlDoc.ChildNodes()
         If oXmlNodes.Count > 0 Then
@@ -528,7 +527,6 @@ Public Class GardelixXmlDoc
         Dim oXmlNode As XmlNode
         Dim nIndex As Integer = 0
         Dim nCount As Integer = 0
-        Dim bFound As Boolean = False
 
         oXmlNodes = oXmlDoc.ChildNodes()
         If oXmlNodes.Count > 0 Then
@@ -557,7 +555,6 @@ Public Class GardelixXmlDoc
         Dim sProductElem As String
         Dim sProductIdElem As String
         Dim sProductNameElem As String
-        Dim sIdAttr As String
         Dim sProdId As String = ""
         Dim sProdName As String = ""
         Dim oProdItem As GardelixKeyValGroup = New GardelixKeyValGroup
@@ -565,7 +562,6 @@ Public Class GardelixXmlDoc
         sProductElem = "product"
         sProductIdElem = "id"
         sProductNameElem = "Name"
-        sIdAttr = "id"
 
         If oXmlNode.HasChildNodes Then
 
@@ -680,7 +676,6 @@ Public Class GardelixXmlDoc
         Dim oXmlNode As XmlNode
         Dim nIndex As Integer = 0
         Dim nCount As Integer = 0
-        Dim bFound As Boolean = False
 
         oXmlNodes = oXmlDoc.ChildNodes()
         If oXmlNodes.Count > 0 Then
@@ -709,18 +704,11 @@ Public Class GardelixXmlDoc
         On Error Resume Next
         Dim sHaspElem As String
         Dim sHaspIdElem As String
-        Dim sHaspIdAttr As String
-        Dim sIdAttr As String
         Dim sHaspId As String = ""
-        Dim sHaspVal As String = ""
         Dim bFound As Boolean = False
-
-        Dim oHaspItem As GardelixKeyValGroup = New GardelixKeyValGroup
 
         sHaspElem = "hasp"
         sHaspIdElem = "id"
-        sHaspIdAttr = "id"
-        sIdAttr = "id"
 
         If oXmlNode.HasChildNodes Then
 
@@ -750,7 +738,6 @@ Public Class GardelixXmlDoc
 
                             Dim nSearchIndex As Integer = 0
                             Dim nSearchCount As Integer = 0
-                            Dim bGotProdDet As Boolean = False
                             Dim oXmlSearchNodes As XmlNodeList
                             Dim oXmlSearchNode As XmlNode
                             Dim oXmlSearchElem As XmlElement
@@ -773,7 +760,6 @@ Public Class GardelixXmlDoc
                                             OutVal = sHaspId
 
                                             bFound = True
-                                            bGotProdDet = True
 
                                         End If
 
