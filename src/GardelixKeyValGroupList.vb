@@ -1,16 +1,16 @@
 Public Class GardelixKeyValGroupList
 
     Private sGrpName As String = ""
-    Private AL_KeyValItem As ArrayList
+    Private AL_KeyValGroup As ArrayList
 
     Private Sub ClearData()
         sGrpName = ""
-        AL_KeyValItem.Clear()
+        AL_KeyValGroup.Clear()
     End Sub
     Public Sub New()
         On Error Resume Next
         sGrpName = ""
-        AL_KeyValItem = New ArrayList
+        AL_KeyValGroup = New ArrayList
     End Sub
 
     Public Property GroupListName() As String
@@ -24,23 +24,23 @@ Public Class GardelixKeyValGroupList
 
     Public Sub AddKeyValGroup(ByVal KeyValGroup As GardelixKeyValGroup)
         On Error Resume Next
-        AL_KeyValItem.Add(New GardelixKeyValGroup(KeyValGroup.GroupItemName, KeyValGroup.GetKeyValList))
+        AL_KeyValGroup.Add(New GardelixKeyValGroup(KeyValGroup.GroupItemName, KeyValGroup.GetKeyValList))
     End Sub
     Public ReadOnly Property Count() As Integer
         Get
             Dim iCount As Integer = 0
             On Error Resume Next
-            iCount = AL_KeyValItem.Count
+            iCount = AL_KeyValGroup.Count
             Return iCount
         End Get
     End Property
     Public Sub GetKeyValGroup(ByVal Index As Integer, ByRef KeyValGroup As GardelixKeyValGroup)
         On Error Resume Next
         KeyValGroup.ClearData()
-        If AL_KeyValItem.Count > 0 Then
-            If (Index >= 0) And (Index < AL_KeyValItem.Count) Then
+        If AL_KeyValGroup.Count > 0 Then
+            If (Index >= 0) And (Index < AL_KeyValGroup.Count) Then
                 Dim oKeyValGroup As New GardelixKeyValGroup
-                oKeyValGroup = CType(AL_KeyValItem.Item(Index), GardelixKeyValGroup)
+                oKeyValGroup = CType(AL_KeyValGroup.Item(Index), GardelixKeyValGroup)
                 KeyValGroup.GroupItemName = oKeyValGroup.GroupItemName
                 If oKeyValGroup.KeyValItemCount > 0 Then
                     Dim oKeyValItem As New GardelixKeyValItem
