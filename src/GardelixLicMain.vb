@@ -679,10 +679,10 @@ Public Class GardelixLicMain
         Try
             sProductInfoXml = GetProductHaspIDFromProductIDXml(sProductId, False)
             If sProductInfoXml.Trim.Length > 0 Then
-                Dim osavdoc As New GardelixXmlDoc
-                osavdoc.LoadXmlDataFromString(sProductInfoXml)
-                If osavdoc.IsDataLoaded Then
-                    osavdoc.FillProducthaspId(sHaspStrOnly)
+                Dim oGardelixXmlDoc As New GardelixXmlDoc
+                oGardelixXmlDoc.LoadXmlDataFromString(sProductInfoXml)
+                If oGardelixXmlDoc.IsDataLoaded Then
+                    oGardelixXmlDoc.FillProducthaspId(sHaspStrOnly)
                 End If
             End If
         Catch ex As Exception
